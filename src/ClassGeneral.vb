@@ -1,6 +1,12 @@
 Public Class ClassGeneral
 
     Public sCadena As String
+
+    Shared Sub New()
+        '---Chr y Asc usan la página de códigos ANSI (1252), que .NET solo tiene una vez registrada
+        Encoding.RegisterProvider(CodePagesEncodingProvider.Instance)
+    End Sub
+
     Function Encrip(ByVal sTexto As String, ByVal sProceso As String) As String
         Dim iPos As Integer
         Dim iLargo As Integer
