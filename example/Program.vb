@@ -1,5 +1,3 @@
-Imports RaldeNia
-
 Module Program
     Sub Main(args As String())
         Dim oGeneral As New ClassGeneral()

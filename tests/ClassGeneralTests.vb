@@ -1,6 +1,3 @@
-Imports RaldeNia
-Imports Xunit
-
 Public Class ClassGeneralTests
 
     <Fact>
