@@ -168,7 +168,7 @@ Public Class ClassGeneral
                 If Not bSinMsg Then sCadena = "Longitud del Número no Corresponde a una Cédula/RUC" & sMsgComp
                 Return False
             End If
-            iDigito = Int(Microsoft.VisualBasic.Right(sNumero, 1))
+            iDigito = Int(Microsoft.VisualBasic.Right(Trim(sNumero), 1))
             If Len(Trim(sNumero)) = 10 Then
                 '-----Cedula Normal
                 sLetraRuc = "212121212"  '---para Cedulas

@@ -21,6 +21,7 @@ Public Class ClassGeneralTests
 
     <Theory>
     <InlineData("1710034065")>
+    <InlineData("1710034065 ")>
     <InlineData("1710034065001")>
     <InlineData("1760001630001")>
     <InlineData("1761234564001")>
