@@ -144,7 +144,7 @@ Public Class ClassGeneral
                 End Select
             End If
             Dim iTmp As Integer, iNumTmp As Integer, iTmp2 As Integer, iMulTmp As Integer, iModulo As Integer
-            Dim iDigito As Integer, ibpln As Integer, sLetraTmp As String
+            Dim iDigito As Integer, iDigCalculado As Integer, sLetraTmp As String
             iTmp = 10
             ValidaRuc = False
             '---Que todos los Caracteres sean Numericos ---------------------------------
@@ -180,9 +180,9 @@ Public Class ClassGeneral
                     iMulLet = iMulLet + iMulTmp
                 Next i
                 iModulo = iMulLet Mod iTmp
-                ibpln = 0
-                If iModulo > 0 Then ibpln = iTmp - iModulo
-                If ibpln <> iDigito Then
+                iDigCalculado = 0
+                If iModulo > 0 Then iDigCalculado = iTmp - iModulo
+                If iDigCalculado <> iDigito Then
                     If Not bSinMsg Then sCadena = "Dígito Verificador de Cédula " & sMsgComp & "es Incorrecto"
                     Return False
                 End If
@@ -217,7 +217,7 @@ Public Class ClassGeneral
                         iTmp = 10
                         iDigito = Int(Mid(sNumero, 10, 1))
                 End Select
-                ibpln = 0
+                iDigCalculado = 0
                 iMulLet = 0
                 For i = 1 To 9
                     iNumTmp = CInt(Mid(sNumero, i, 1))
@@ -229,9 +229,9 @@ Public Class ClassGeneral
                     iMulLet = iMulLet + iMulTmp
                 Next i
                 iModulo = iMulLet Mod iTmp
-                ibpln = 0
-                If iModulo > 0 Then ibpln = iTmp - iModulo
-                If Int(ibpln) <> Int(iDigito) Then
+                iDigCalculado = 0
+                If iModulo > 0 Then iDigCalculado = iTmp - iModulo
+                If Int(iDigCalculado) <> Int(iDigito) Then
                     If iTerDig = 6 And bRucPub = True Then
                         bRucPub = False
                         GoTo 1
