@@ -195,7 +195,7 @@ Public Class ClassGeneral
                     Return False
                 End If
                 bRucPub = False
-                If iTerDig = "6" Then bRucPub = True
+                If iTerDig = 6 Then bRucPub = True
 1:
                 Select Case iTerDig
                     Case 9   '-----RUC Normal
@@ -231,7 +231,7 @@ Public Class ClassGeneral
                 iModulo = iMulLet Mod iTmp
                 iDigCalculado = 0
                 If iModulo > 0 Then iDigCalculado = iTmp - iModulo
-                If Int(iDigCalculado) <> Int(iDigito) Then
+                If iDigCalculado <> iDigito Then
                     If iTerDig = 6 And bRucPub = True Then
                         bRucPub = False
                         GoTo 1
